@@ -463,21 +463,21 @@ Public Class CSignalOutput
         ' values and unit.
         Select Case FunctionArguments.Item(PARAM_DEVICE_VARIABLE_SELECTION).IntValue
             Case 0
-                l_dTemp = CType(PrepareStringForParsing(m_RangeMinVF.Value), Double)
-                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxVF.Value), Double)
-
-                m_SignalOutputCtrl.XAxisUnit = FunctionArguments.Item(PARAM_VOLUME_FLOW_MIN).Unit
-
-                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinVF.Value), Double)
-                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxVF.Value), Double)
-            Case 1
                 l_dTemp = CType(PrepareStringForParsing(m_RangeMinFV.Value), Double)
                 l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxFV.Value), Double)
 
-                m_SignalOutputCtrl.XAxisUnit = FunctionArguments.Item(PARAM_VELOCITY_OF_SOUND_MIN).Unit
+                m_SignalOutputCtrl.XAxisUnit = FunctionArguments.Item(PARAM_VOLUME_FLOW_MIN).Unit
 
                 m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinFV.Value), Double)
                 m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxFV.Value), Double)
+            Case 1
+                l_dTemp = CType(PrepareStringForParsing(m_RangeMinVF.Value), Double)
+                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxVF.Value), Double)
+
+                m_SignalOutputCtrl.XAxisUnit = FunctionArguments.Item(PARAM_VELOCITY_OF_SOUND_MIN).Unit
+
+                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinVF.Value), Double)
+                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxVF.Value), Double)
             Case 2
                 l_dTemp = CType(PrepareStringForParsing(m_RangeMinMF.Value), Double)
                 l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxMF.Value), Double)
