@@ -830,7 +830,7 @@ Namespace Methods
                                    (m_ZeroDefault(2) <> Nothing) Then
                                     Dim args(2) As IFunctionArgument
                                     ' The write targets come from Obj2 of the selected row. Obj2
-                                    ' must list at least three items, because CheckResponse below
+                                    ' must list at least three items, because the write handler
                                     ' sets flag index 2 in the array sized here.
                                     m_TransGroup = m_InitialCtrlTables(m_TableNo)(m_SelectionCtrl.ComboBox.SelectedIndex + m_SelectorOffset).Obj2
                                     ReDim m_TransFlags(Me.m_TransGroup.Length - 1)
@@ -845,6 +845,8 @@ Namespace Methods
                                     Me.FunctionArguments(3 + 12).Value = Me.FunctionArguments(3 + 9).Value
                                     args(2) = Me.FunctionArguments(3 + 12)
                                     Me.WriteToDevice(args)
+                                    ' This read reply must not set a flag of the write group.
+                                    Exit Sub
                                 End If
                             Case &H40 ' Read Object 1 and write to Display obj controlled
                             Case &H50 ' Read Object 1 and write to Display obj controlled
