@@ -55,7 +55,7 @@ Public Class ZeroCalibrationTests
         Bar.NextButton.PerformClick()
     End Sub
 
-    Private Sub Type(ByVal a_Text As String)
+    Private Sub TypeIntoEditor(ByVal a_Text As String)
         Find(Of TextBox)(Editor).Text = a_Text
     End Sub
 
@@ -76,7 +76,7 @@ Public Class ZeroCalibrationTests
         Assert.Equal("3", Editor.Value)
         Assert.Equal("Check the value; Next writes it to the device.", Message)
 
-        Type("4.25")
+        TypeIntoEditor("4.25")
         Bar.NextButton.PerformClick()
         PumpUntil(Function() m_Device(ITEM_VALUE) = "4.25")
         Assert.Equal("4.25", m_args(1).Value)
@@ -125,7 +125,7 @@ Public Class ZeroCalibrationTests
     Public Sub TextThatIsNoNumber_IsNotWrittenAndDisablesNext()
         Start()
         Run(0)
-        Type("zero")
+        TypeIntoEditor("zero")
         Bar.NextButton.PerformClick()
 
         Assert.Equal(CParameterControl.e_DataState.BadValue, Editor.DataState)
@@ -174,7 +174,7 @@ Public Class ZeroCalibrationTests
         Run(0)
         Assert.Equal("68", Find(Of TextBox)(Editor).Text)
 
-        Type("77")
+        TypeIntoEditor("77")
         Bar.NextButton.PerformClick()
         PumpUntil(Function() m_Device(ITEM_VALUE) = "25")
     End Sub
