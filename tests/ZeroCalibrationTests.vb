@@ -122,7 +122,7 @@ Public Class ZeroCalibrationTests
     End Sub
 
     <Fact>
-    Public Sub TextThatIsNoNumber_IsNotWrittenAndDisablesNext()
+    Public Sub TextThatIsNoNumber_IsNotWrittenAndDisablesNextUntilANumberIsTyped()
         Start()
         Run(0)
         TypeIntoEditor("zero")
@@ -132,6 +132,12 @@ Public Class ZeroCalibrationTests
         Assert.Equal("The value is invalid. Enter a number.", Message)
         Assert.False(Bar.NextButton.Enabled)
         Assert.Equal("3", m_Device(ITEM_VALUE))
+
+        TypeIntoEditor("7")
+        Assert.True(Bar.NextButton.Enabled)
+        Bar.NextButton.PerformClick()
+        PumpUntil(Function() m_Device(ITEM_VALUE) = "7")
+        Assert.Equal("The value has been written. Press Next to finish.", Message)
     End Sub
 
     <Fact>

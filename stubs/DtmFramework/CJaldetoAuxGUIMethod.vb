@@ -46,6 +46,17 @@ Namespace JALDETO.GUI
         Protected Overridable Sub StateChanged(ByVal sender As CJaldetoButton, ByVal NewState As Integer)
         End Sub
 
+        ''' <summary>
+        ''' The user has typed a valid value into the editor. Next is disabled only where a step
+        ''' refused the editor's value, so Next is enabled again and the bar steps back one state:
+        ''' Next then runs the refused step again.
+        ''' </summary>
+        Friend Sub EditorValueCorrected()
+            If CJaldetoProgressBar1.NextButton.Enabled OrElse CJaldetoProgressBar1.State = 0 Then Return
+            CJaldetoProgressBar1.NextButton.Enabled = True
+            CJaldetoProgressBar1.State -= 1
+        End Sub
+
         Private Sub CJaldetoProgressBar1_StateChanged(ByVal sender As CJaldetoButton, ByVal NewState As Integer) Handles CJaldetoProgressBar1.StateChanged
             StateChanged(sender, NewState)
         End Sub

@@ -113,6 +113,7 @@ Namespace JALDETO.GUI.Controls
         Private m_FuncArg As IFunctionArgument
         Private m_ConversionMethod As MethodInfo
         Private m_ConversionArgs As IFunctionArgument()
+        Private m_SettingValue As Boolean
 
         Public Property Conversion As Double = 1
         Public Property AppEnv As IAppEnvironment
@@ -124,6 +125,7 @@ Namespace JALDETO.GUI.Controls
             Controls.Add(m_Unit)
             Controls.Add(m_Caption)
             Size = New Size(560, 24)
+            AddHandler m_ValueBox.TextChanged, AddressOf ValueBox_TextChanged
         End Sub
 
         Public Property FuncArg() As IFunctionArgument
@@ -165,7 +167,9 @@ Namespace JALDETO.GUI.Controls
                 Return Convert(m_ValueBox.Text, False)
             End Get
             Set(ByVal value As String)
+                m_SettingValue = True
                 m_ValueBox.Text = Convert(value, True)
+                m_SettingValue = False
             End Set
         End Property
 
@@ -195,6 +199,19 @@ Namespace JALDETO.GUI.Controls
         Protected Overrides Sub OnLayout(ByVal e As LayoutEventArgs)
             m_Caption.Width = CaptionWidth()
             MyBase.OnLayout(e)
+        End Sub
+
+        ''' <summary>
+        ''' A valid value typed by the user, not set through Value, is reported to the method page
+        ''' that holds this control.
+        ''' </summary>
+        Private Sub ValueBox_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+            If m_SettingValue OrElse DataState = e_DataState.BadValue Then Return
+            Dim page As Control = Parent
+            Do Until page Is Nothing OrElse TypeOf page Is CJaldetoAuxGUIMethod
+                page = page.Parent
+            Loop
+            If page IsNot Nothing Then CType(page, CJaldetoAuxGUIMethod).EditorValueCorrected()
         End Sub
 
         Private Shared Function IsNumber(ByVal a_Text As String) As Boolean
