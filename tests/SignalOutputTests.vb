@@ -75,13 +75,17 @@ Public Class SignalOutputTests
         Assert.Equal(0.5, c.LFCHyst)
     End Sub
 
-    <Fact>
-    Public Sub VelocityOfSoundSelection_DrawsTheVelocityOfSoundRangeWithItsUnit()
-        Dim c As CGDCCurrentOutput = Chart(3, 1)
+    <Theory>
+    <InlineData(1, "m/s", 1000.0, 2000.0)>
+    <InlineData(6, "m/s", 0.0, 12.0)>
+    <InlineData(7, "m/s", 900.0, 1900.0)>
+    <InlineData(8, "dB", 10.0, 90.0)>
+    Public Sub DeviceVariableSelection_DrawsThatVariablesRangeWithItsUnit(ByVal a_Selection As Integer, ByVal a_Unit As String, ByVal a_Value0 As Double, ByVal a_Value100 As Double)
+        Dim c As CGDCCurrentOutput = Chart(3, a_Selection)
 
-        Assert.Equal("m/s", c.XAxisUnit)
-        Assert.Equal(1000.0, c.Value0Percent)
-        Assert.Equal(2000.0, c.Value100Percent)
+        Assert.Equal(a_Unit, c.XAxisUnit)
+        Assert.Equal(a_Value0, c.Value0Percent)
+        Assert.Equal(a_Value100, c.Value100Percent)
     End Sub
 
     <Fact>

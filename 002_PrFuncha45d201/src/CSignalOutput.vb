@@ -86,6 +86,12 @@ Public Class CSignalOutput
     Dim m_RangeMaxDiag As ParameterControl
     Dim m_RangeMinLevel As ParameterControl
     Dim m_RangeMaxLevel As ParameterControl
+    Dim m_RangeMinDiagVF As ParameterControl
+    Dim m_RangeMaxDiagVF As ParameterControl
+    Dim m_RangeMinDiagGain As ParameterControl
+    Dim m_RangeMaxDiagGain As ParameterControl
+    Dim m_RangeMinDiagSNR As ParameterControl
+    Dim m_RangeMaxDiagSNR As ParameterControl
 
     Dim m_SignalOutputCtrl As CGDCCurrentOutput
     Dim m_InfoLabel As Label
@@ -313,58 +319,58 @@ Public Class CSignalOutput
         Me.Controls.Add(m_RangeMaxLevel)
 
         ' Diag velocity of sound at 0% of output range
-        m_RangeMinLevel = New ParameterControl
-        m_RangeMinLevel.ParameterId = FunctionArguments.Item(PARAM_DIAG_VELOCITY_OF_SOUND_MIN).ID
+        m_RangeMinDiagVF = New ParameterControl
+        m_RangeMinDiagVF.ParameterId = FunctionArguments.Item(PARAM_DIAG_VELOCITY_OF_SOUND_MIN).ID
 
-        m_RangeMinLevel.Location = New System.Drawing.Point(268, 415)
-        m_RangeMinLevel.Size = New System.Drawing.Size(245, 30)
-        m_RangeMinLevel.LabelWidth = 100
-        Me.Controls.Add(m_RangeMinLevel)
+        m_RangeMinDiagVF.Location = New System.Drawing.Point(268, 415)
+        m_RangeMinDiagVF.Size = New System.Drawing.Size(245, 30)
+        m_RangeMinDiagVF.LabelWidth = 100
+        Me.Controls.Add(m_RangeMinDiagVF)
 
         ' Diag velocity of sound at 100% of output range
-        m_RangeMaxLevel = New ParameterControl
-        m_RangeMaxLevel.ParameterId = FunctionArguments.Item(PARAM_DIAG_VELOCITY_OF_SOUND_MAX).ID
+        m_RangeMaxDiagVF = New ParameterControl
+        m_RangeMaxDiagVF.ParameterId = FunctionArguments.Item(PARAM_DIAG_VELOCITY_OF_SOUND_MAX).ID
 
-        m_RangeMaxLevel.Location = New System.Drawing.Point(567, 415)
-        m_RangeMaxLevel.Size = New System.Drawing.Size(245, 30)
-        m_RangeMaxLevel.LabelWidth = 100
-        Me.Controls.Add(m_RangeMaxLevel)
+        m_RangeMaxDiagVF.Location = New System.Drawing.Point(567, 415)
+        m_RangeMaxDiagVF.Size = New System.Drawing.Size(245, 30)
+        m_RangeMaxDiagVF.LabelWidth = 100
+        Me.Controls.Add(m_RangeMaxDiagVF)
 
         ' Diag gain at 0% of output range
-        m_RangeMinLevel = New ParameterControl
-        m_RangeMinLevel.ParameterId = FunctionArguments.Item(PARAM_DIAG_GAIN_MIN).ID
+        m_RangeMinDiagGain = New ParameterControl
+        m_RangeMinDiagGain.ParameterId = FunctionArguments.Item(PARAM_DIAG_GAIN_MIN).ID
 
-        m_RangeMinLevel.Location = New System.Drawing.Point(268, 415)
-        m_RangeMinLevel.Size = New System.Drawing.Size(245, 30)
-        m_RangeMinLevel.LabelWidth = 100
-        Me.Controls.Add(m_RangeMinLevel)
+        m_RangeMinDiagGain.Location = New System.Drawing.Point(268, 415)
+        m_RangeMinDiagGain.Size = New System.Drawing.Size(245, 30)
+        m_RangeMinDiagGain.LabelWidth = 100
+        Me.Controls.Add(m_RangeMinDiagGain)
 
         ' Diag gain at 100% of output range
-        m_RangeMaxLevel = New ParameterControl
-        m_RangeMaxLevel.ParameterId = FunctionArguments.Item(PARAM_DIAG_GAIN_MAX).ID
+        m_RangeMaxDiagGain = New ParameterControl
+        m_RangeMaxDiagGain.ParameterId = FunctionArguments.Item(PARAM_DIAG_GAIN_MAX).ID
 
-        m_RangeMaxLevel.Location = New System.Drawing.Point(567, 415)
-        m_RangeMaxLevel.Size = New System.Drawing.Size(245, 30)
-        m_RangeMaxLevel.LabelWidth = 100
-        Me.Controls.Add(m_RangeMaxLevel)
+        m_RangeMaxDiagGain.Location = New System.Drawing.Point(567, 415)
+        m_RangeMaxDiagGain.Size = New System.Drawing.Size(245, 30)
+        m_RangeMaxDiagGain.LabelWidth = 100
+        Me.Controls.Add(m_RangeMaxDiagGain)
 
         ' Diag SNR at 0% of output range
-        m_RangeMinLevel = New ParameterControl
-        m_RangeMinLevel.ParameterId = FunctionArguments.Item(PARAM_DIAG_SNR_MIN).ID
+        m_RangeMinDiagSNR = New ParameterControl
+        m_RangeMinDiagSNR.ParameterId = FunctionArguments.Item(PARAM_DIAG_SNR_MIN).ID
 
-        m_RangeMinLevel.Location = New System.Drawing.Point(268, 415)
-        m_RangeMinLevel.Size = New System.Drawing.Size(245, 30)
-        m_RangeMinLevel.LabelWidth = 100
-        Me.Controls.Add(m_RangeMinLevel)
+        m_RangeMinDiagSNR.Location = New System.Drawing.Point(268, 415)
+        m_RangeMinDiagSNR.Size = New System.Drawing.Size(245, 30)
+        m_RangeMinDiagSNR.LabelWidth = 100
+        Me.Controls.Add(m_RangeMinDiagSNR)
 
         ' Diag SNR at 100% of output range
-        m_RangeMaxLevel = New ParameterControl
-        m_RangeMaxLevel.ParameterId = FunctionArguments.Item(PARAM_DIAG_SNR_MAX).ID
+        m_RangeMaxDiagSNR = New ParameterControl
+        m_RangeMaxDiagSNR.ParameterId = FunctionArguments.Item(PARAM_DIAG_SNR_MAX).ID
 
-        m_RangeMaxLevel.Location = New System.Drawing.Point(567, 415)
-        m_RangeMaxLevel.Size = New System.Drawing.Size(245, 30)
-        m_RangeMaxLevel.LabelWidth = 100
-        Me.Controls.Add(m_RangeMaxLevel)
+        m_RangeMaxDiagSNR.Location = New System.Drawing.Point(567, 415)
+        m_RangeMaxDiagSNR.Size = New System.Drawing.Size(245, 30)
+        m_RangeMaxDiagSNR.LabelWidth = 100
+        Me.Controls.Add(m_RangeMaxDiagSNR)
 
 
         m_SignalOutputCtrl = New CGDCCurrentOutput
@@ -519,29 +525,29 @@ Public Class CSignalOutput
                 m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinLevel.Value), Double)
                 m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxLevel.Value), Double)
             Case 7
-                l_dTemp = CType(PrepareStringForParsing(m_RangeMinLevel.Value), Double)
-                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxLevel.Value), Double)
+                l_dTemp = CType(PrepareStringForParsing(m_RangeMinDiagVF.Value), Double)
+                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxDiagVF.Value), Double)
 
                 m_SignalOutputCtrl.XAxisUnit = FunctionArguments.Item(PARAM_DIAG_VELOCITY_OF_SOUND_MIN).Unit
 
-                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinLevel.Value), Double)
-                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxLevel.Value), Double)
+                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinDiagVF.Value), Double)
+                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxDiagVF.Value), Double)
             Case 8
-                l_dTemp = CType(PrepareStringForParsing(m_RangeMinLevel.Value), Double)
-                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxLevel.Value), Double)
+                l_dTemp = CType(PrepareStringForParsing(m_RangeMinDiagGain.Value), Double)
+                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxDiagGain.Value), Double)
 
                 m_SignalOutputCtrl.XAxisUnit = FunctionArguments.Item(PARAM_DIAG_GAIN_MIN).Unit
 
-                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinLevel.Value), Double)
-                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxLevel.Value), Double)
+                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinDiagGain.Value), Double)
+                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxDiagGain.Value), Double)
             Case 9
-                l_dTemp = CType(PrepareStringForParsing(m_RangeMinLevel.Value), Double)
-                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxLevel.Value), Double)
+                l_dTemp = CType(PrepareStringForParsing(m_RangeMinDiagSNR.Value), Double)
+                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxDiagSNR.Value), Double)
 
                 m_SignalOutputCtrl.XAxisUnit = FunctionArguments.Item(PARAM_DIAG_SNR_MIN).Unit
 
-                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinLevel.Value), Double)
-                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxLevel.Value), Double)
+                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinDiagSNR.Value), Double)
+                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxDiagSNR.Value), Double)
         End Select
 
         ' Maps argument values 0..3 to the chart's polarity enum. Any other value keeps the
