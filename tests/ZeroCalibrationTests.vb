@@ -12,7 +12,8 @@ Public Class ZeroCalibrationTests
     Implements IDisposable
 
     Private Const ITEM_VALUE As String = "2249_32"
-    Private ReadOnly m_args As IFunctionArgument() = LoadArguments("ZeroCalibration")
+    Private Const ROW_EDIT As String = "H01;LBL_EditZeroOffset;2249_32;2249_32;;;1"
+    Private m_args As IFunctionArgument() = LoadArguments("ZeroCalibration")
     Private m_Device As CHartDevice
     Private m_Form As Form
     Private m_Page As CJaldetoAuxGUIMethod
@@ -53,6 +54,12 @@ Public Class ZeroCalibrationTests
         Bar.NextButton.PerformClick()
         Selection.ComboBox.SelectedIndex = a_Choice
         Bar.NextButton.PerformClick()
+    End Sub
+
+    ''' <summary>Appends a second control table: its caption row, then the edit row.</summary>
+    Private Sub AddSecondTable()
+        m_args = m_args.Concat({"CTRL_TABLE_02", "H00;LBL_ZeroFunction;;;;;1", ROW_EDIT}.Select(
+            Function(v, i) CType(New CFunctionArgument("ZC_TABLE_2_" & i, "Control table", v, "", ""), IFunctionArgument))).ToArray()
     End Sub
 
     Private Sub TypeIntoEditor(ByVal a_Text As String)
@@ -119,6 +126,59 @@ Public Class ZeroCalibrationTests
         PumpUntil(Function() Editor.Visible)
         Assert.Equal("12", Editor.Value)
         Assert.False(Field(Of ProgressBar)(m_Page, "m_ProgressCtrl").Visible)
+    End Sub
+
+    <Fact>
+    Public Sub MeasurementWithAVeryLongMeasuringTime_CapsTheProgressScale()
+        Start()
+        m_Device.MeasuringTime = 2200
+        Dim progress As ProgressBar = Field(Of ProgressBar)(m_Page, "m_ProgressCtrl")
+        Run(2)
+
+        PumpUntil(Function() progress.Visible)
+        Assert.Equal(Integer.MaxValue, progress.Maximum)
+        m_Device("_STATE_BYTE") = "64"
+        PumpUntil(Function() Editor.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub MeasurementThatStartsTheSecondTable_GoesOnToItsRowWhichWritesTheResult()
+        m_args(8).Value = "H17;LBL_MeasureZeroPoint;2249_12;2249_32;;;1"
+        AddSecondTable()
+        Start()
+        m_Device.MeasuringTime = 0
+        Run(2)
+
+        PumpUntil(Function() Bar.NextButton.Enabled)
+        Assert.Equal(3, Bar.State)
+        Bar.NextButton.PerformClick()
+        Assert.True(Editor.Visible)
+        Assert.Equal("12", Editor.Value)
+        Bar.NextButton.PerformClick()
+        PumpUntil(Function() m_Device(ITEM_VALUE) = "12")
+    End Sub
+
+    <Fact>
+    Public Sub SingleRowFirstTableWithoutQuickSuccession_TakesTheReadStep()
+        m_args(5).Value = "H10;LBL_MeasureZeroPoint;2249_12;2249_32;;;1"
+        m_args(6).Value = "CTRL_TABLE_02"
+        m_args(7).Value = "H00;LBL_ZeroFunction;;;;;1"
+        Start()
+        Bar.NextButton.PerformClick()
+
+        Assert.Equal("Please wait while the device carries out the function.", Message)
+        Assert.True(m_Device.Connected)
+    End Sub
+
+    <Fact>
+    Public Sub EditListedBelowAnotherFunction_ShowsTheEditorOnTheFirstRun()
+        m_args(6).Value = m_args(7).Value
+        m_args(7).Value = ROW_EDIT
+        Start()
+        Run(1)
+
+        Assert.True(Editor.Visible)
+        Assert.Equal("Check the value; Next writes it to the device.", Message)
     End Sub
 
     <Fact>

@@ -31,7 +31,7 @@ Namespace Methods
         Private m_WriteCommand As String = Nothing
 
         Private m_TransGroup() As String
-        Private m_TransFlags() As Boolean
+        Private m_TransFlags() As Boolean = {}
         Private m_CalStatus As Byte
         Private m_ZeroDefault(2) As String
         Private m_KalRückgabeWert(3) As Byte
@@ -454,7 +454,10 @@ Namespace Methods
                         Else
                             m_QuickSuccession = False
                         End If
-                    Else
+                    End If
+                    ' Unless quick succession has just moved on, the row's objects are read now.
+                    ' TableIndex stays 0 where quick succession does not apply.
+                    If TableIndex = 0 Or TableIndex = 1 Or TableIndex = 8 Then
                         WriteMessage(m_Message, "MSG_WaitFunctionExecution", FontStyle.Regular, Color.Black)
                         m_TransGroup = m_CurrCtrlLine.Obj1
                         ' The defaults are cleared so that values from an earlier run cannot
@@ -727,6 +730,9 @@ Namespace Methods
                                 Case &H10 ' Read Object 1 Mask obj controlled
                                     m_Editor.Value = a_args.DoubleValue.ToString
                                     AccomplishCtrl_2(m_CurrCtrlWord(1))
+                                    ' The follow-up step has run: CheckResponse must not run it
+                                    ' again, nor set a flag of a write group that it started.
+                                    Exit Sub
                                 Case &H20, &H30, &H40, &H50 ' Read Object 1 and write to Display obj controlled
                                 Case &H60 ' Read Object 1 and copy to Object 2 continuously
                             End Select
@@ -744,7 +750,7 @@ Namespace Methods
                             ' and value below.
                             m_DelayTime = m_EndTime.ToFileTime - m_ActualTime.ToFileTime
                             m_ProgressCtrl.Visible = True
-                            m_ProgressCtrl.Maximum = CInt(IIf(m_DelayTime < Integer.MaxValue, CInt(m_DelayTime), Integer.MaxValue))
+                            m_ProgressCtrl.Maximum = CInt(If(m_DelayTime < Integer.MaxValue, CInt(m_DelayTime), Integer.MaxValue))
                             m_ProgressCtrl.Value = 0
                             'Connect to the device
                             Me.OpenCommunication()
@@ -767,7 +773,7 @@ Namespace Methods
                             ' an 8 s window and 3 s left, this is 80,000,000 - 30,000,000 =
                             ' 50,000,000.
                             m_RemainingPeriod = m_DelayTime - (m_EndTime.ToFileTime - Date.Now.ToFileTime)
-                            m_ProgressCtrl.Value = CInt(IIf(m_RemainingPeriod < Integer.MaxValue And CInt(m_RemainingPeriod) <= m_ProgressCtrl.Maximum, CInt(m_RemainingPeriod), Integer.MaxValue))
+                            m_ProgressCtrl.Value = CInt(If(m_RemainingPeriod < Integer.MaxValue AndAlso CInt(m_RemainingPeriod) <= m_ProgressCtrl.Maximum, CInt(m_RemainingPeriod), Integer.MaxValue))
                             ' While bit &H40 of the state byte is clear, the same status read is
                             ' issued again. Each reply moves the bar on until the end time passes.
                             ' Once the bit is set, the bar is filled and argument 18 (3 + 15) is
