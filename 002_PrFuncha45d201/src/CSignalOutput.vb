@@ -78,14 +78,14 @@ Public Class CSignalOutput
     Dim m_RangeMaxVF As ParameterControl
     Dim m_RangeMinMF As ParameterControl
     Dim m_RangeMaxMF As ParameterControl
-    Dim m_RangeMinTemp As ParameterControl
-    Dim m_RangeMaxTemp As ParameterControl
-    Dim m_RangeMinCond As ParameterControl
-    Dim m_RangeMaxCond As ParameterControl
-    Dim m_RangeMinDiag As ParameterControl
-    Dim m_RangeMaxDiag As ParameterControl
-    Dim m_RangeMinLevel As ParameterControl
-    Dim m_RangeMaxLevel As ParameterControl
+    Dim m_RangeMinFlowSpeed As ParameterControl
+    Dim m_RangeMaxFlowSpeed As ParameterControl
+    Dim m_RangeMinGain As ParameterControl
+    Dim m_RangeMaxGain As ParameterControl
+    Dim m_RangeMinSNR As ParameterControl
+    Dim m_RangeMaxSNR As ParameterControl
+    Dim m_RangeMinDiagFlowSpeed As ParameterControl
+    Dim m_RangeMaxDiagFlowSpeed As ParameterControl
     Dim m_RangeMinDiagVF As ParameterControl
     Dim m_RangeMaxDiagVF As ParameterControl
     Dim m_RangeMinDiagGain As ParameterControl
@@ -247,76 +247,76 @@ Public Class CSignalOutput
         Me.Controls.Add(m_RangeMaxMF)
 
         ' FlowSpeed at 0% of output range
-        m_RangeMinTemp = New ParameterControl
-        m_RangeMinTemp.ParameterId = FunctionArguments.Item(PARAM_FLOW_SPEED_MIN).ID
+        m_RangeMinFlowSpeed = New ParameterControl
+        m_RangeMinFlowSpeed.ParameterId = FunctionArguments.Item(PARAM_FLOW_SPEED_MIN).ID
 
-        m_RangeMinTemp.Location = New System.Drawing.Point(268, 415)
-        m_RangeMinTemp.Size = New System.Drawing.Size(245, 30)
-        m_RangeMinTemp.LabelWidth = 100
-        Me.Controls.Add(m_RangeMinTemp)
+        m_RangeMinFlowSpeed.Location = New System.Drawing.Point(268, 415)
+        m_RangeMinFlowSpeed.Size = New System.Drawing.Size(245, 30)
+        m_RangeMinFlowSpeed.LabelWidth = 100
+        Me.Controls.Add(m_RangeMinFlowSpeed)
 
         ' FlowSpeed at 100% of output range
-        m_RangeMaxTemp = New ParameterControl
-        m_RangeMaxTemp.ParameterId = FunctionArguments.Item(PARAM_FLOW_SPEED_MAX).ID
+        m_RangeMaxFlowSpeed = New ParameterControl
+        m_RangeMaxFlowSpeed.ParameterId = FunctionArguments.Item(PARAM_FLOW_SPEED_MAX).ID
 
-        m_RangeMaxTemp.Location = New System.Drawing.Point(567, 415)
-        m_RangeMaxTemp.Size = New System.Drawing.Size(245, 30)
-        m_RangeMaxTemp.LabelWidth = 100
-        Me.Controls.Add(m_RangeMaxTemp)
+        m_RangeMaxFlowSpeed.Location = New System.Drawing.Point(567, 415)
+        m_RangeMaxFlowSpeed.Size = New System.Drawing.Size(245, 30)
+        m_RangeMaxFlowSpeed.LabelWidth = 100
+        Me.Controls.Add(m_RangeMaxFlowSpeed)
 
         ' Gain at 0% of output range
-        m_RangeMinCond = New ParameterControl
-        m_RangeMinCond.ParameterId = FunctionArguments.Item(PARAM_GAIN_MIN).ID
+        m_RangeMinGain = New ParameterControl
+        m_RangeMinGain.ParameterId = FunctionArguments.Item(PARAM_GAIN_MIN).ID
 
-        m_RangeMinCond.Location = New System.Drawing.Point(268, 415)
-        m_RangeMinCond.Size = New System.Drawing.Size(245, 30)
-        m_RangeMinCond.LabelWidth = 100
-        Me.Controls.Add(m_RangeMinCond)
+        m_RangeMinGain.Location = New System.Drawing.Point(268, 415)
+        m_RangeMinGain.Size = New System.Drawing.Size(245, 30)
+        m_RangeMinGain.LabelWidth = 100
+        Me.Controls.Add(m_RangeMinGain)
 
         ' Gain at 100% of output range
-        m_RangeMaxCond = New ParameterControl
-        m_RangeMaxCond.ParameterId = FunctionArguments.Item(PARAM_GAIN_MAX).ID
+        m_RangeMaxGain = New ParameterControl
+        m_RangeMaxGain.ParameterId = FunctionArguments.Item(PARAM_GAIN_MAX).ID
 
-        m_RangeMaxCond.Location = New System.Drawing.Point(567, 415)
-        m_RangeMaxCond.Size = New System.Drawing.Size(245, 30)
-        m_RangeMaxCond.LabelWidth = 100
-        Me.Controls.Add(m_RangeMaxCond)
+        m_RangeMaxGain.Location = New System.Drawing.Point(567, 415)
+        m_RangeMaxGain.Size = New System.Drawing.Size(245, 30)
+        m_RangeMaxGain.LabelWidth = 100
+        Me.Controls.Add(m_RangeMaxGain)
 
         ' SNR at 0% of output range
-        m_RangeMinDiag = New ParameterControl
-        m_RangeMinDiag.ParameterId = FunctionArguments.Item(PARAM_SNR_MIN).ID
+        m_RangeMinSNR = New ParameterControl
+        m_RangeMinSNR.ParameterId = FunctionArguments.Item(PARAM_SNR_MIN).ID
 
-        m_RangeMinDiag.Location = New System.Drawing.Point(268, 415)
-        m_RangeMinDiag.Size = New System.Drawing.Size(245, 30)
-        m_RangeMinDiag.LabelWidth = 100
-        Me.Controls.Add(m_RangeMinDiag)
+        m_RangeMinSNR.Location = New System.Drawing.Point(268, 415)
+        m_RangeMinSNR.Size = New System.Drawing.Size(245, 30)
+        m_RangeMinSNR.LabelWidth = 100
+        Me.Controls.Add(m_RangeMinSNR)
 
         ' SNR at 100% of output range
-        m_RangeMaxDiag = New ParameterControl
-        m_RangeMaxDiag.ParameterId = FunctionArguments.Item(PARAM_SNR_MAX).ID
+        m_RangeMaxSNR = New ParameterControl
+        m_RangeMaxSNR.ParameterId = FunctionArguments.Item(PARAM_SNR_MAX).ID
 
-        m_RangeMaxDiag.Location = New System.Drawing.Point(567, 415)
-        m_RangeMaxDiag.Size = New System.Drawing.Size(245, 30)
-        m_RangeMaxDiag.LabelWidth = 100
-        Me.Controls.Add(m_RangeMaxDiag)
+        m_RangeMaxSNR.Location = New System.Drawing.Point(567, 415)
+        m_RangeMaxSNR.Size = New System.Drawing.Size(245, 30)
+        m_RangeMaxSNR.LabelWidth = 100
+        Me.Controls.Add(m_RangeMaxSNR)
 
         ' Diag flow speed at 0% of output range
-        m_RangeMinLevel = New ParameterControl
-        m_RangeMinLevel.ParameterId = FunctionArguments.Item(PARAM_DIAG_FLOW_SPEED_MIN).ID
+        m_RangeMinDiagFlowSpeed = New ParameterControl
+        m_RangeMinDiagFlowSpeed.ParameterId = FunctionArguments.Item(PARAM_DIAG_FLOW_SPEED_MIN).ID
 
-        m_RangeMinLevel.Location = New System.Drawing.Point(268, 415)
-        m_RangeMinLevel.Size = New System.Drawing.Size(245, 30)
-        m_RangeMinLevel.LabelWidth = 100
-        Me.Controls.Add(m_RangeMinLevel)
+        m_RangeMinDiagFlowSpeed.Location = New System.Drawing.Point(268, 415)
+        m_RangeMinDiagFlowSpeed.Size = New System.Drawing.Size(245, 30)
+        m_RangeMinDiagFlowSpeed.LabelWidth = 100
+        Me.Controls.Add(m_RangeMinDiagFlowSpeed)
 
         ' Diag flow speed at 100% of output range
-        m_RangeMaxLevel = New ParameterControl
-        m_RangeMaxLevel.ParameterId = FunctionArguments.Item(PARAM_DIAG_FLOW_SPEED_MAX).ID
+        m_RangeMaxDiagFlowSpeed = New ParameterControl
+        m_RangeMaxDiagFlowSpeed.ParameterId = FunctionArguments.Item(PARAM_DIAG_FLOW_SPEED_MAX).ID
 
-        m_RangeMaxLevel.Location = New System.Drawing.Point(567, 415)
-        m_RangeMaxLevel.Size = New System.Drawing.Size(245, 30)
-        m_RangeMaxLevel.LabelWidth = 100
-        Me.Controls.Add(m_RangeMaxLevel)
+        m_RangeMaxDiagFlowSpeed.Location = New System.Drawing.Point(567, 415)
+        m_RangeMaxDiagFlowSpeed.Size = New System.Drawing.Size(245, 30)
+        m_RangeMaxDiagFlowSpeed.LabelWidth = 100
+        Me.Controls.Add(m_RangeMaxDiagFlowSpeed)
 
         ' Diag velocity of sound at 0% of output range
         m_RangeMinDiagVF = New ParameterControl
@@ -493,37 +493,37 @@ Public Class CSignalOutput
                 m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinMF.Value), Double)
                 m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxMF.Value), Double)
             Case 3
-                l_dTemp = CType(PrepareStringForParsing(m_RangeMinTemp.Value), Double)
-                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxTemp.Value), Double)
+                l_dTemp = CType(PrepareStringForParsing(m_RangeMinFlowSpeed.Value), Double)
+                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxFlowSpeed.Value), Double)
 
                 m_SignalOutputCtrl.XAxisUnit = FunctionArguments.Item(PARAM_FLOW_SPEED_MIN).Unit
 
-                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinTemp.Value), Double)
-                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxTemp.Value), Double)
+                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinFlowSpeed.Value), Double)
+                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxFlowSpeed.Value), Double)
             Case 4
-                l_dTemp = CType(PrepareStringForParsing(m_RangeMinCond.Value), Double)
-                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxCond.Value), Double)
+                l_dTemp = CType(PrepareStringForParsing(m_RangeMinGain.Value), Double)
+                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxGain.Value), Double)
 
                 m_SignalOutputCtrl.XAxisUnit = FunctionArguments.Item(PARAM_GAIN_MIN).Unit
 
-                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinCond.Value), Double)
-                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxCond.Value), Double)
+                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinGain.Value), Double)
+                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxGain.Value), Double)
             Case 5
-                l_dTemp = CType(PrepareStringForParsing(m_RangeMinDiag.Value), Double)
-                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxDiag.Value), Double)
+                l_dTemp = CType(PrepareStringForParsing(m_RangeMinSNR.Value), Double)
+                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxSNR.Value), Double)
 
                 m_SignalOutputCtrl.XAxisUnit = FunctionArguments.Item(PARAM_SNR_MIN).Unit
 
-                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinDiag.Value), Double)
-                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxDiag.Value), Double)
+                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinSNR.Value), Double)
+                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxSNR.Value), Double)
             Case 6
-                l_dTemp = CType(PrepareStringForParsing(m_RangeMinLevel.Value), Double)
-                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxLevel.Value), Double)
+                l_dTemp = CType(PrepareStringForParsing(m_RangeMinDiagFlowSpeed.Value), Double)
+                l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxDiagFlowSpeed.Value), Double)
 
                 m_SignalOutputCtrl.XAxisUnit = FunctionArguments.Item(PARAM_DIAG_FLOW_SPEED_MIN).Unit
 
-                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinLevel.Value), Double)
-                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxLevel.Value), Double)
+                m_SignalOutputCtrl.Value0Percent = CType(PrepareStringForParsing(m_RangeMinDiagFlowSpeed.Value), Double)
+                m_SignalOutputCtrl.Value100Percent = CType(PrepareStringForParsing(m_RangeMaxDiagFlowSpeed.Value), Double)
             Case 7
                 l_dTemp = CType(PrepareStringForParsing(m_RangeMinDiagVF.Value), Double)
                 l_dTemp2 = CType(PrepareStringForParsing(m_RangeMaxDiagVF.Value), Double)
