@@ -420,47 +420,47 @@ Public Class CSignalOutput
 
                     ' Current arguments are scaled by 1000 before they reach the chart, e.g. 0.004
                     ' becomes 4.0. Every current below uses the same factor.
-                    m_SignalOutputCtrl.Current0Percent = CType(FunctionArguments.Item(PARAM_CURRENT_MIN_HART).DoubleValue * 1000.0, Double)
-                    m_SignalOutputCtrl.CurrentMin = CType(FunctionArguments.Item(PARAM_EXT_CURRENT_RANGE_MIN_HART).DoubleValue * 1000.0, Double)
+                    m_SignalOutputCtrl.Current0Percent = FunctionArguments.Item(PARAM_CURRENT_MIN_HART).DoubleValue * 1000.0
+                    m_SignalOutputCtrl.CurrentMin = FunctionArguments.Item(PARAM_EXT_CURRENT_RANGE_MIN_HART).DoubleValue * 1000.0
                 Else
                     m_CurrentMinHART.Visible = False
                     m_CurrentMinNonHART.Visible = True
 
-                    m_SignalOutputCtrl.Current0Percent = CType(FunctionArguments.Item(PARAM_CURRENT_MIN_NON_HART).DoubleValue * 1000.0, Double)
-                    m_SignalOutputCtrl.CurrentMin = CType(FunctionArguments.Item(PARAM_EXT_CURRENT_RANGE_MIN_NON_HART).DoubleValue * 1000.0, Double)
+                    m_SignalOutputCtrl.Current0Percent = FunctionArguments.Item(PARAM_CURRENT_MIN_NON_HART).DoubleValue * 1000.0
+                    m_SignalOutputCtrl.CurrentMin = FunctionArguments.Item(PARAM_EXT_CURRENT_RANGE_MIN_NON_HART).DoubleValue * 1000.0
                 End If
             Case 1
                 m_CurrentMinHART.Visible = False
                 m_CurrentMinNonHART.Visible = True
 
-                m_SignalOutputCtrl.Current0Percent = CType(FunctionArguments.Item(PARAM_CURRENT_MIN_NON_HART).DoubleValue * 1000.0, Double)
-                m_SignalOutputCtrl.CurrentMin = CType(FunctionArguments.Item(PARAM_EXT_CURRENT_RANGE_MIN_NON_HART).DoubleValue * 1000.0, Double)
+                m_SignalOutputCtrl.Current0Percent = FunctionArguments.Item(PARAM_CURRENT_MIN_NON_HART).DoubleValue * 1000.0
+                m_SignalOutputCtrl.CurrentMin = FunctionArguments.Item(PARAM_EXT_CURRENT_RANGE_MIN_NON_HART).DoubleValue * 1000.0
             Case 2
                 If FunctionArguments.Item(SELECTOR_COMMUNICATION_SELECT).IntValue = 2 And FunctionArguments.Item(SELECTOR_HART_ENABLED).IntValue = 1 Then
                     m_CurrentMinHART.Visible = True
                     m_CurrentMinNonHART.Visible = False
 
-                    m_SignalOutputCtrl.Current0Percent = CType(FunctionArguments.Item(PARAM_CURRENT_MIN_HART).DoubleValue * 1000.0, Double)
-                    m_SignalOutputCtrl.CurrentMin = CType(FunctionArguments.Item(PARAM_EXT_CURRENT_RANGE_MIN_HART).DoubleValue * 1000.0, Double)
+                    m_SignalOutputCtrl.Current0Percent = FunctionArguments.Item(PARAM_CURRENT_MIN_HART).DoubleValue * 1000.0
+                    m_SignalOutputCtrl.CurrentMin = FunctionArguments.Item(PARAM_EXT_CURRENT_RANGE_MIN_HART).DoubleValue * 1000.0
                 Else
                     m_CurrentMinHART.Visible = False
                     m_CurrentMinNonHART.Visible = True
 
-                    m_SignalOutputCtrl.Current0Percent = CType(FunctionArguments.Item(PARAM_CURRENT_MIN_NON_HART).DoubleValue * 1000.0, Double)
-                    m_SignalOutputCtrl.CurrentMin = CType(FunctionArguments.Item(PARAM_EXT_CURRENT_RANGE_MIN_NON_HART).DoubleValue * 1000.0, Double)
+                    m_SignalOutputCtrl.Current0Percent = FunctionArguments.Item(PARAM_CURRENT_MIN_NON_HART).DoubleValue * 1000.0
+                    m_SignalOutputCtrl.CurrentMin = FunctionArguments.Item(PARAM_EXT_CURRENT_RANGE_MIN_NON_HART).DoubleValue * 1000.0
                 End If
 
         End Select
 
         ' The 100% current and the upper current limit do not depend on PARAM_OPTION or HART.
-        m_SignalOutputCtrl.Current100Percent = CType(FunctionArguments.Item(PARAM_CURRENT_MAX).DoubleValue * 1000.0, Double)
-        m_SignalOutputCtrl.CurrentMax = CType(FunctionArguments.Item(PARAM_EXT_CURRENT_RANGE_MAX).DoubleValue * 1000.0, Double)
+        m_SignalOutputCtrl.Current100Percent = FunctionArguments.Item(PARAM_CURRENT_MAX).DoubleValue * 1000.0
+        m_SignalOutputCtrl.CurrentMax = FunctionArguments.Item(PARAM_EXT_CURRENT_RANGE_MAX).DoubleValue * 1000.0
 
         m_SignalOutputCtrl.ToolTipTextErrorCurrent = FunctionArguments.Item(PARAM_ERROR_CURRENT).Name
         m_SignalOutputCtrl.ToolTipTextCurrent0Percent = FunctionArguments.Item(PARAM_CURRENT_MIN_NON_HART).Name
         m_SignalOutputCtrl.ToolTipTextCurrent100Percent = FunctionArguments.Item(PARAM_CURRENT_MAX).Name
         ' The error current uses the same ×1000 scaling as the other currents.
-        m_SignalOutputCtrl.ErrorCurrent = CType(FunctionArguments.Item(PARAM_ERROR_CURRENT).DoubleValue * 1000.0, Double)
+        m_SignalOutputCtrl.ErrorCurrent = FunctionArguments.Item(PARAM_ERROR_CURRENT).DoubleValue * 1000.0
 
         ' The device variable selection picks which 0%/100% pair is parsed into l_dTemp/l_dTemp2
         ' and drawn. The axis unit is taken from the pair's minimum parameter. CType from String
@@ -564,10 +564,10 @@ Public Class CSignalOutput
         End Select
 
         ' Unlike the currents, limitation and low-flow cutoff values are passed unscaled.
-        m_SignalOutputCtrl.RangeMin = CType(FunctionArguments.Item(PARAM_LIMITATION_MIN).DoubleValue, Double)
-        m_SignalOutputCtrl.RangeMax = CType(FunctionArguments.Item(PARAM_LIMITATION_MAX).DoubleValue, Double)
-        m_SignalOutputCtrl.LFC = CType(FunctionArguments.Item(PARAM_LFC).DoubleValue, Double)
-        m_SignalOutputCtrl.LFCHyst = CType(FunctionArguments.Item(PARAM_LFC_HYST).DoubleValue, Double)
+        m_SignalOutputCtrl.RangeMin = FunctionArguments.Item(PARAM_LIMITATION_MIN).DoubleValue
+        m_SignalOutputCtrl.RangeMax = FunctionArguments.Item(PARAM_LIMITATION_MAX).DoubleValue
+        m_SignalOutputCtrl.LFC = FunctionArguments.Item(PARAM_LFC).DoubleValue
+        m_SignalOutputCtrl.LFCHyst = FunctionArguments.Item(PARAM_LFC_HYST).DoubleValue
 
         ' Only a strictly greater 0% value counts as invalid, e.g. 10 and 5 hide the chart and
         ' show Panel1 with the invalid-range text. Equal values still draw the chart.
