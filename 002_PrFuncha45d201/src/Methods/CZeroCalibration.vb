@@ -708,7 +708,6 @@ Namespace Methods
 
         End Sub
         Protected Overrides Sub ICommunication_ReadAsyncEvent(ByVal a_args As IReadItemEventArgs)
-            Dim intCtrlHigh As Integer
             Dim TransReadGroup() As String = New String() {"_STATE_BYTE", "CALIB_STAT"}
             Dim BusyPool As Integer
             Trace.WriteLine(m_ReadCommand & " - Read Event")
@@ -725,8 +724,7 @@ Namespace Methods
                 Case "2249_12" ' Zero Offset Exact
                     Select Case a_args.ResponseCode(0)
                         Case 0
-                            intCtrlHigh = m_CurrCtrlWord(0)
-                            Select Case intCtrlHigh
+                            Select Case m_CurrCtrlWord(0)
                                 Case &H10 ' Read Object 1 Mask obj controlled
                                     m_Editor.Value = a_args.DoubleValue.ToString
                                     AccomplishCtrl_2(m_CurrCtrlWord(1))
@@ -750,7 +748,7 @@ Namespace Methods
                             ' and value below.
                             m_DelayTime = m_EndTime.ToFileTime - m_ActualTime.ToFileTime
                             m_ProgressCtrl.Visible = True
-                            m_ProgressCtrl.Maximum = CInt(If(m_DelayTime < Integer.MaxValue, CInt(m_DelayTime), Integer.MaxValue))
+                            m_ProgressCtrl.Maximum = If(m_DelayTime < Integer.MaxValue, CInt(m_DelayTime), Integer.MaxValue)
                             m_ProgressCtrl.Value = 0
                             'Connect to the device
                             Me.OpenCommunication()
@@ -773,7 +771,7 @@ Namespace Methods
                             ' an 8 s window and 3 s left, this is 80,000,000 - 30,000,000 =
                             ' 50,000,000.
                             m_RemainingPeriod = m_DelayTime - (m_EndTime.ToFileTime - Date.Now.ToFileTime)
-                            m_ProgressCtrl.Value = CInt(If(m_RemainingPeriod < Integer.MaxValue AndAlso CInt(m_RemainingPeriod) <= m_ProgressCtrl.Maximum, CInt(m_RemainingPeriod), Integer.MaxValue))
+                            m_ProgressCtrl.Value = If(m_RemainingPeriod < Integer.MaxValue AndAlso CInt(m_RemainingPeriod) <= m_ProgressCtrl.Maximum, CInt(m_RemainingPeriod), Integer.MaxValue)
                             ' While bit &H40 of the state byte is clear, the same status read is
                             ' issued again. Each reply moves the bar on until the end time passes.
                             ' Once the bit is set, the bar is filled and argument 18 (3 + 15) is
@@ -823,8 +821,7 @@ Namespace Methods
                     BusyPool = 2
                     If Not m_Cancel And m_method_active And Not m_DelayedResponse Then
 
-                        intCtrlHigh = m_CurrCtrlWord(0)
-                        Select Case intCtrlHigh
+                        Select Case m_CurrCtrlWord(0)
                             Case &H10 ' Read Object 1 Mask obj controlled
                             Case &H20 ' Read Object 1 and write to Display obj controlled
                             Case &H30 ' Read Object 1 and write to Display obj controlled
@@ -883,7 +880,6 @@ Namespace Methods
             Else
                 MyBase.ICommunication_WriteAsyncEvent(a_args)
             End If
-            Dim Response As Boolean
             Select Case a_args.Item
                 ' The returned item picks which transfer flag is set. Other items use flag 0.
                 Case "2159_32" ' Zero offset 1
@@ -896,9 +892,7 @@ Namespace Methods
                     Trace.WriteLine("Zero offset 3")
                     ReturnIndex = 2
             End Select
-            Response = CheckResponse(a_args.ResponseCode(0), ReturnIndex)
-
-            Dim Disable_Commands As Boolean = Response
+            Dim Disable_Commands As Boolean = CheckResponse(a_args.ResponseCode(0), ReturnIndex)
             If m_ActiveCtrlTables(0) Is Nothing And m_ActiveCtrlTables(1) Is Nothing And Disable_Commands Then _
             Me.CloseCommunication()
 
@@ -919,7 +913,7 @@ Namespace Methods
                     Next
                     ' Setting State to Steps after the final write keeps write replies from
                     ' re-entering AccomplishCtrl_2.
-                    If CJaldetoProgressBar1.State - 0 <> CJaldetoProgressBar1.Steps _
+                    If CJaldetoProgressBar1.State <> CJaldetoProgressBar1.Steps _
                     And (CJaldetoProgressBar1.State > 0) _
                     And Disable_Commands _
                     Then
